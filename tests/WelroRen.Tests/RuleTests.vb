@@ -1,4 +1,3 @@
-Imports Xunit
 
 ''' <summary>The rounding rules that the rate and the machining values rest on (mKosa).</summary>
 Public Class RuleTests
