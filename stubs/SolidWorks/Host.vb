@@ -41,6 +41,7 @@ Module Host
                                                      End Sub)
         Next
         AddHandler model.Rebuilt, Sub() view.Text = model.Describe()
+        AddHandler window.Shown, Sub() view.Select(0, 0)
         AddHandler window.FormClosed, Sub() addins.ForEach(Function(a) a.DisconnectFromSW())
         window.Controls.Add(view)
         window.Controls.Add(menu)
