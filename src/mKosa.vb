@@ -647,11 +647,11 @@ Friend Module mKosa
                             gridArray(6) = (KSMaster * 1000)
                         End If
 
-                        ' Angular rows add the raw rate-model value, a
+                        ' Angular rows add the rate-model value in radians, a
                         ' "type,docUnits,units,precision" string, and the lower and upper limits
                         ' in system units.
                         ReDim Preserve gridArray(10)
-                        gridArray(7) = KSMaster
+                        gridArray(7) = If(kosa0 = 0, KSMaster, ChangeDimAgl(KSMaster * 1000, 8))
 
                         gridArray(8) = String.Format("{0},{1},{2},{3}", m_swD.GetType.ToString, tmpDocUnits, tmpUnis, tmpIntTolPc)
                         gridArray(9) = array1(0)
