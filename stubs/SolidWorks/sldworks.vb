@@ -46,7 +46,7 @@ Namespace SolidWorks.Interop.sldworks
         Public ReadOnly Property Extension As ModelDocExtension
         Public ReadOnly Property SelectionManager As Object
         ''' <summary>Raised by the rebuild and redraw calls, so that the host can refresh its view.</summary>
-        Public Event Rebuilt()
+        Friend Event Rebuilt()
 
         ''' <summary>Reads the part file: one record a line, fields split by blanks, "#" starts a comment.</summary>
         Public Sub New(PartFile As String)
@@ -169,7 +169,7 @@ Namespace SolidWorks.Interop.sldworks
         End Sub
 
         ''' <summary>The host's text view of the part: values in mm, or degrees for angles.</summary>
-        Public Function Describe() As String
+        Friend Function Describe() As String
             Dim text As New Text.StringBuilder("active configuration: " & Active?.Name & vbCrLf)
             For Each d As DisplayDimension In AllDims()
                 Dim dimObj As Dimension = d.Dimension
