@@ -315,10 +315,10 @@ NextConfigSet:
                 swDisDim = swFeat.GetFirstDisplayDimension
                 swDim = swDisDim.GetDimension
 
-                dimUpLow(0) = ListView1.Items(i).SubItems(2).Text
-                dimUpLow(1) = ListView1.Items(i).SubItems(3).Text
+                dimUpLow(0) = CDbl(ListView1.Items(i).SubItems(4).Text) / 1000
+                dimUpLow(1) = CDbl(ListView1.Items(i).SubItems(3).Text) / 1000
 
-                swDim.SetSystemValue3(CDbl(ListView1.Items(i).SubItems(1).Text) / 1000, swInConfigurationOpts_e.swThisConfiguration, Nothing)
+                swDim.SetSystemValue3(CDbl(ListView1.Items(i).SubItems(2).Text) / 1000, swInConfigurationOpts_e.swThisConfiguration, Nothing)
                 swDim.SetToleranceValues(dimUpLow(0), dimUpLow(1))
 
                 swActiveDoc.ClearSelection2(True)

@@ -272,6 +272,8 @@ Friend Module mKosa
                     tmpIntDimPc = ds_DimPrecision
                 ElseIf ds_TolPrecision = -2 Then
                     Debugger.Break()
+                Else
+                    tmpIntDimPc = ds_TolPrecision
                 End If
             Else
                 tmpIntDimPc = DisplayDimObj.GetPrimaryTolPrecision2
@@ -327,6 +329,8 @@ Friend Module mKosa
                 swPrimaryTolPrecision2 = ds_DimPrecision
             ElseIf ds_TolPrecision = -2 Then
                 Debugger.Break()
+            Else
+                swPrimaryTolPrecision2 = ds_TolPrecision
             End If
         Else
             swPrimaryTolPrecision2 = DisplayDimObj.GetPrimaryTolPrecision2
@@ -690,6 +694,7 @@ Friend Module mKosa
         Else
             MsgBox(strDimName & vbCrLf & "の公差率が0~100の範囲を超えているため起動できません", MsgBoxStyle.Critical, "公差率適用モデル作成ツール")
         End If
+        sform.Dispose()
     End Sub
 
     ''' <summary>
@@ -706,7 +711,8 @@ Friend Module mKosa
     Private Function GetKosa(ByVal pValue As Double, ByVal pSetValue As Double, ByVal pMin As Double, ByVal pMax As Double) As Integer
         ' Gives the rate in hundredths of a percent, rounded to Integer: value 10.02, nominal 10,
         ' limits -0.05/+0.05 gives (10.02 - 9.95) / 0.1 * 10000 = 7000. The caller divides by
-        ' 10000 to get 0.7. A zero-width band (pMax = pMin) divides by zero.
+        ' 10000 to get 0.7. A zero-width band (pMax = pMin) has no rate and is taken as mid-band.
+        If pMax = pMin Then Return 5000
         Return (pValue - (pSetValue + pMin)) / (pMax - pMin) * 100 * 100
     End Function
 

@@ -82,7 +82,10 @@ Public Class JobTests
 
     <Fact>
     Public Sub RunAgainOnTheRateConfigurationTheRatesComeFromItsValues()
-        Dim app As SldWorks = Connect(SamplePart())
+        ' D6 has a zero-width band: it has no rate.
+        Dim part As List(Of String) = SamplePart()
+        part.Insert(part.IndexOf("feature Boss-Extrude1 Extrusion"), "dim D6 type=2 value=0.02 tol=2 min=0 max=0 prec=2,2,2,2")
+        Dim app As SldWorks = Connect(part)
         ApplyRates(app)
         Dim rows As String() = Nothing
         Run(app, Tool, Sub(window)
@@ -94,6 +97,7 @@ Public Class JobTests
         Assert.Equal({"D1@Sketch1@Part1|上下寸法許容差|50|0.05|-0.02|100|50.05",
                       "D2@Sketch1@Part1|普通許容差|30|0.1|-0.1|50|30",
                       "D3@Sketch1@Part1|上下寸法許容差|30|0.5|-0.5|75|30.25",
+                      "D6@Sketch1@Part1|上下寸法許容差|20|0|0|-|20",
                       "D1@Boss-Extrude1@Part1|上下寸法許容差|12|0.2|0|0|12"}, rows)
         Assert.Equal(30.25, Find(app, "D3@Sketch1@Part1").GetDimension().GetSystemValue2(Rated) * 180 / Math.PI, 6)
     End Sub
