@@ -1,6 +1,6 @@
 Imports SolidWorks.Interop.sldworks
 
-''' <summary>Job 1: SolidWorks loads the add-in.</summary>
+''' <summary>SolidWorks loads the add-in.</summary>
 Public Class AddinTests
 
     <Fact>

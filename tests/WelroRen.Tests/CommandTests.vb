@@ -1,7 +1,7 @@
 Imports SolidWorks.Interop.sldworks
 
-''' <summary>Jobs 2 to 7, run from the add-in's menu items on the stand-in's sample part.</summary>
-Public Class JobTests
+''' <summary>The add-in's commands, run from its menu items on the stand-in's sample part.</summary>
+Public Class CommandTests
 
     Private Const Tool As Integer = 0
     Private Const ClearText As Integer = 1
