@@ -264,12 +264,10 @@ Public Class ToleranceConfigForm
                     DimDecimal = SwDisdim.GetPrimaryTolPrecision
                     KirisageVal = ChangeAglDim(ListView1.Items(i).SubItems(6).Text, DimDecimal)
 
-                    ' The parentheses pass a copy of dimSetVal, so ZeroAwaseDim_new cannot change
-                    ' the value held here even if its parameter is ByRef.
-                    Call ZeroAwaseDim_new((dimSetVal), SwDisdim, dimUpLow, 0)
+                    Call ZeroAwaseDim_new(dimSetVal, SwDisdim, dimUpLow, False)
 
                 Else
-                    Call ZeroAwaseDim_new((dimSetVal), SwDisdim, dimUpLow, 0)
+                    Call ZeroAwaseDim_new(dimSetVal, SwDisdim, dimUpLow, False)
 
                 End If
 
@@ -333,7 +331,7 @@ NextConfigSet:
     ''' Only digits, backspace and "." get through, so a minus sign cannot be typed.
     ''' </summary>
     Private Sub NumericUpDown1_KeyPress(sender As Object, e As KeyPressEventArgs) Handles NumericUpDown1.KeyPress
-        If e.KeyChar < Chr(AscW("0")) OrElse Chr(AscW("9")) < e.KeyChar Then
+        If e.KeyChar < "0"c OrElse "9"c < e.KeyChar Then
             If e.KeyChar <> ControlChars.Back AndAlso e.KeyChar <> "." Then
                 e.Handled = True
             End If
@@ -346,7 +344,7 @@ NextConfigSet:
         Dim strFeatName As String
 
         For i As Integer = 0 To ListView1.Items.Count - 1
-            If g_Cancel AndAlso ListView1.Items(CInt(i.ToString)).Checked = True Then
+            If g_Cancel AndAlso ListView1.Items(i).Checked = True Then
                 Continue For
             End If
             strFeatName = ListView1.Items(i).SubItems(0).Text
@@ -380,7 +378,7 @@ NextConfigSet:
                 ' The precision to restore is kept in the item's Tag.
                 SetPrecision(SwDisdim, ListView1.Items(i).Tag)
 
-                strFeatName = ListView1.Items(CInt(i.ToString)).SubItems(0).Text
+                strFeatName = ListView1.Items(i).SubItems(0).Text
                 swModelDoc.Extension.SelectByID2(strFeatName, "DIMENSION", 0.0#, 0.0#, 0.0#, True, 0, Nothing, 0)
             End If
         Next

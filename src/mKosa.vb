@@ -71,7 +71,7 @@ Friend Module mKosa
         DimObj = DisplayDimObj.GetDimension
         dimNewVal = DimObj.GetSystemValue2(ConfBSNameStr)
 
-        typStr = Val(DisplayDimObj.GetType)
+        typStr = DisplayDimObj.GetType
         ' Copy the base configuration value into this configuration only, then clear the callout
         ' text above the value.
         DimObj.SetSystemValue3(dimNewVal, swSetValueInConfiguration_e.swSetValue_InThisConfiguration, Nothing)  'New Value
@@ -101,7 +101,7 @@ Friend Module mKosa
 
         Dim tmp As Double, typStr As Integer
         '単位、公差の小数点位置の取得
-        typStr = Val(DisplayDimObj.GetType)
+        typStr = DisplayDimObj.GetType
         Dim swTolPre As Integer = DisplayDimObj.GetPrimaryTolPrecision
         Dim swAltPre As Integer = DisplayDimObj.GetAlternatePrecision
         Dim swAltTolPre As Integer = DisplayDimObj.GetAlternateTolPrecision
@@ -363,9 +363,9 @@ Friend Module mKosa
         ' Counts significant decimals of pValue in mm (pValue * 1000, at most 8). 0.00125 gives
         ' 1.25000000, trailing zeros are dropped, and the result is 2. Zero or a whole mm value
         ' returns 0. Split(".") expects the current culture to format decimals with a period.
-        If pValue = 0 Then Return Nothing
+        If pValue = 0 Then Return 0
         Dim tmpStr() As String = (pValue * 1000).ToString("F8").Split(".")
-        If tmpStr(1).Replace("0", "") = "" Then Return Nothing
+        If tmpStr(1).Replace("0", "") = "" Then Return 0
         Dim tmpEnd As String = tmpStr(1).Substring(tmpStr(1).Length - 1, 1)
         tmpStr(1) = tmpStr(1).Substring(0, tmpStr(1).Length - 1)
         While CDbl(tmpEnd) = 0
@@ -451,7 +451,7 @@ Friend Module mKosa
                 '既に存在する場合は次へ
                 cnt = sform.ListView1.Items.Count
                 findFg = False
-                For c = 0 To cnt - 1 Step +1
+                For c = 0 To cnt - 1
                     ' Match on FullName, so a dimension reached from more than one feature is
                     ' listed once.
                     If sform.ListView1.Items.Item(c).SubItems(0).Text = strDimName Then
@@ -616,14 +616,14 @@ Friend Module mKosa
                     ' GetLength(1E-05 / 1000) = 5, giving "0.00001".
                     If dblTolUp.ToString.Contains("E") Then
                         tmpTPre = GetLength(CDbl(dblTolUp.ToString("F8")) / 1000)
-                        tmpTol0Str = (dblTolUp).ToString("F" & tmpTPre.ToString)
+                        tmpTol0Str = dblTolUp.ToString("F" & tmpTPre.ToString)
                     Else
                         tmpTol0Str = dblTolUp.ToString
                     End If
 
                     If dblTolDn.ToString.Contains("E") Then
                         tmpTPre = GetLength(CDbl(dblTolDn.ToString("F8")) / 1000)
-                        tmpTol1Str = (dblTolDn).ToString("F" & tmpTPre.ToString)
+                        tmpTol1Str = dblTolDn.ToString("F" & tmpTPre.ToString)
                     Else
                         tmpTol1Str = dblTolDn.ToString
                     End If
@@ -648,7 +648,7 @@ Friend Module mKosa
                         If kosa0 = 0 Then
                             gridArray(6) = ChangeAglDim(KSMaster, tmpIntTolPc + 1)
                         Else
-                            gridArray(6) = (KSMaster * 1000)
+                            gridArray(6) = KSMaster * 1000
                         End If
 
                         ' Angular rows add the rate-model value in radians, a
