@@ -42,7 +42,7 @@ Public Class ToleranceConfigForm
 
             lvitem.SubItems(5).Text = KosaVal
 
-            If KosaVal2 = 3 Then
+            If KosaVal2 = swDimensionType_e.swAngularDimension Then
                 lvitem.SubItems(6).Text = AfterVal * 1000
                 lvitem.SubItems(7).Text = ChangeDimAgl(AfterVal * 1000, 8)
             Else

@@ -159,7 +159,7 @@ Friend Module mKosa
         tmp5Str = ""
 
         ' 角度単位の寸法以外は任意の桁数まで考慮
-        If (DimType = 3 AndAlso intDocUnits = 2 AndAlso intUnits = -1) OrElse (DimType = 3 AndAlso intUnits = 2) Then
+        If (DimType = swDimensionType_e.swAngularDimension AndAlso intDocUnits = 2 AndAlso intUnits = -1) OrElse (DimType = swDimensionType_e.swAngularDimension AndAlso intUnits = 2) Then
             ' Angular branch only: the fractional digits of the scaled value are kept as text and
             ' joined back on after truncation. The joined text replaces the result only if it
             ' parses as a number.
@@ -251,7 +251,7 @@ Friend Module mKosa
         Dim swPrimaryPrecision As Integer   '寸法の小数点位置
         Dim swPrimaryTolPrecision As Integer  '公差の小数点位置
 
-        If DisplayDimObj.GetType <> 3 Then
+        If DisplayDimObj.GetType <> swDimensionType_e.swAngularDimension Then
             swDispDimType = GetLength(DimValDbl)
 
             swPrimaryPrecision = GetLength(disMaxMin(0))
@@ -471,7 +471,7 @@ Friend Module mKosa
                     Dim dblTolUpD As Double
                     Dim dblTolDnD As Double
 
-                    If swDispDim.GetType = 3 Then
+                    If swDispDim.GetType = swDimensionType_e.swAngularDimension Then
                         '角度のデータの場合,苦の　BSと取得
                         Dim swConfig As SolidWorks.Interop.sldworks.Configuration
                         swConfig = swModelDoc.GetActiveConfiguration
@@ -566,7 +566,7 @@ Friend Module mKosa
                     If kosa0 = 0 Then
                         kosa = 0.5
                     Else
-                        If m_swD.GetType = 3 Then
+                        If m_swD.GetType = swDimensionType_e.swAngularDimension Then
                             Dim tmp As Integer
                             tmp = m_swD.GetPrimaryTolPrecision
                             '公差の小数点位置
@@ -637,7 +637,7 @@ Friend Module mKosa
                     tmpDocUnits = swActiveDoc.Extension.GetUserPreferenceInteger(51, 0)
                     tmpUnis = m_swD.GetUnits
 
-                    If m_swD.GetType = 3 Then
+                    If m_swD.GetType = swDimensionType_e.swAngularDimension Then
                         ' 公差の小数点位置
                         Dim tmpIntTolPc As Integer
                         tmpIntTolPc = m_swD.GetPrimaryTolPrecision
@@ -892,7 +892,7 @@ Friend Module mKosa
 
     Private Function KiriageAngleSub(ByVal DimType As Integer, ByVal intDocUnits As Integer, ByVal intUnits As Integer) As Boolean
         '角度単位の寸法以外は任意の桁数まで考慮
-        If (DimType = 3 AndAlso intDocUnits = 2 AndAlso intUnits = -1) OrElse (DimType = 3 AndAlso intUnits = 2) Then
+        If (DimType = swDimensionType_e.swAngularDimension AndAlso intDocUnits = 2 AndAlso intUnits = -1) OrElse (DimType = swDimensionType_e.swAngularDimension AndAlso intUnits = 2) Then
             Return True
         Else
             Return False
