@@ -98,22 +98,15 @@ Public Class ToleranceConfigForm
         Dim SwDisdim As DisplayDimension
         Dim swDim As Dimension
 
-        Dim KirisageVal As Double
         Dim KosaVal As Double
         Dim KosaRitu As Double
         Dim dimGetVal As Double
         Dim dimSetVal As Double
-        Dim DimFullName As String
-        Dim DimFeatName As String
-        Dim DimDimen As String
-        Dim ConfHead As String
         Dim ConfName As String
 
-        Dim DimDecimal As Integer
         Dim DimType As Integer
         Dim dimStr As String
-        Dim ConfHenkoStr, ConfHeadStr As String
-        Dim AgraiStr As String
+        Dim ConfHenkoStr As String
         Dim pos As Short
 
         Dim FeatNameStr As String
@@ -123,12 +116,8 @@ Public Class ToleranceConfigForm
 
                 If g_AddConfbret Then
 
-                    pos = InStrRev(g_ConfKSNameStr, "_公差率適用モデル")
-                    ConfHeadStr = Microsoft.VisualBasic.Left(g_ConfKSNameStr, pos - 1)
-                    ConfNameHead = Microsoft.VisualBasic.Mid(g_ConfKSNameStr, pos + 1)
-
                     'Configuration作成
-                    Dim swConf As Configuration = swActiveDoc.AddConfiguration3(g_ConfKSNameStr, "公差用", "", 16)
+                    swActiveDoc.AddConfiguration3(g_ConfKSNameStr, "公差用", "", 16)
                     swActiveDoc.ShowConfiguration2(g_ConfKSNameStr)
                     g_ActChgConfbret = False
 
@@ -203,32 +192,10 @@ Public Class ToleranceConfigForm
                     dimUpLow(1) = CType(ListView1.Items(i).SubItems(3).Text, Double) / 1000
                 End If
 
-                DimFullName = swDim.FullName
-
-                ' Splits from the right, so "D1@Sketch1@Part1" gives DimDimen "D1" and DimFeatName
-                ' "Sketch1".
-                pos = InStrRev(DimFullName, "@")
-                '@前が寸法名
-                DimDimen = Microsoft.VisualBasic.Left(DimFullName, pos - 1)
-
-                pos = InStrRev(DimDimen, "@")
-                '@後が形状名            
-                DimFeatName = Microsoft.VisualBasic.Mid(DimDimen, pos + 1)
-                DimDimen = Microsoft.VisualBasic.Left(DimDimen, pos - 1)
-
-                pos = InStrRev(ConfHenkoStr, "_公差率適用モデル")
-                '_前部がベース名      
-                ConfHead = Microsoft.VisualBasic.Left(ConfHenkoStr, pos - 1)
-                AgraiStr = Microsoft.VisualBasic.Mid(ConfHenkoStr, pos + 1)
-
-                ConfHead = DimDimen + "!#$%%$#!$$" + DimFeatName + "!#$%%$#!$$" + ConfHead + "!#$%%$#!$$" + AgraiStr
-
                 '公差率取得
                 KosaVal = CDbl(ListView1.Items(i).SubItems(5).Text)
 
                 swActiveDoc.ShowConfiguration2(ConfHenkoStr)
-
-                swConf2 = swActiveDoc.GetActiveConfiguration
 
                 'Configuration毎処理（プロパティは標準公差）
                 If Me.CheckBox1.Checked Then
@@ -260,16 +227,7 @@ Public Class ToleranceConfigForm
                 ' the base configuration keeps its design value.
                 swDim.SetSystemValue3(dimSetVal, swInConfigurationOpts_e.swThisConfiguration, Nothing)
 
-                If DimType = swDimensionType_e.swAngularDimension Then
-                    DimDecimal = SwDisdim.GetPrimaryTolPrecision
-                    KirisageVal = ChangeAglDim(ListView1.Items(i).SubItems(6).Text, DimDecimal)
-
-                    Call ZeroAwaseDim_new(dimSetVal, SwDisdim, dimUpLow, False)
-
-                Else
-                    Call ZeroAwaseDim_new(dimSetVal, SwDisdim, dimUpLow, False)
-
-                End If
+                Call ZeroAwaseDim_new(dimSetVal, SwDisdim, dimUpLow, False)
 
                 swActiveDoc.ClearSelection2(True)
                 swActiveDoc.Rebuild(swRebuildOptions_e.swForceRebuildAll)
@@ -354,14 +312,11 @@ NextConfigSet:
 
                 Dim DimPos As Short
                 Dim DimHenkoStr As String
-                Dim DimNameStr As String
                 Dim swFeat As Feature
                 Dim SwDisdim As DisplayDimension
                 Dim swDim As Dimension
 
                 DimHenkoStr = ListView1.Items(i).Text
-                DimPos = InStrRev(DimHenkoStr, "@")
-                DimNameStr = Microsoft.VisualBasic.Left(DimHenkoStr, DimPos - 1)
                 DimPos = InStr(DimHenkoStr, "@")
                 DimHenkoStr = Microsoft.VisualBasic.Mid(DimHenkoStr, DimPos + 1)
                 DimPos = InStr(DimHenkoStr, "@")
@@ -378,7 +333,6 @@ NextConfigSet:
                 ' The precision to restore is kept in the item's Tag.
                 SetPrecision(SwDisdim, ListView1.Items(i).Tag)
 
-                strFeatName = ListView1.Items(i).SubItems(0).Text
                 swModelDoc.Extension.SelectByID2(strFeatName, "DIMENSION", 0.0#, 0.0#, 0.0#, True, 0, Nothing, 0)
             End If
         Next

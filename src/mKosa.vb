@@ -66,12 +66,10 @@ Friend Module mKosa
                                      ByVal ConfKSNameStr As String) As Double
         Dim DimObj As SolidWorks.Interop.sldworks.Dimension
         Dim dimNewVal As Double
-        Dim tmp As Double, typStr As Integer
 
         DimObj = DisplayDimObj.GetDimension
         dimNewVal = DimObj.GetSystemValue2(ConfBSNameStr)
 
-        typStr = DisplayDimObj.GetType
         ' Copy the base configuration value into this configuration only, then clear the callout
         ' text above the value.
         DimObj.SetSystemValue3(dimNewVal, swSetValueInConfiguration_e.swSetValue_InThisConfiguration, Nothing)  'New Value
@@ -99,12 +97,9 @@ Friend Module mKosa
             dimBSVal = DimObj.GetSystemValue2(ConfKSNameStr)
         End If
 
-        Dim tmp As Double, typStr As Integer
-        '単位、公差の小数点位置の取得
+        Dim typStr As Integer
+        '寸法の種類、単位の取得
         typStr = DisplayDimObj.GetType
-        Dim swTolPre As Integer = DisplayDimObj.GetPrimaryTolPrecision
-        Dim swAltPre As Integer = DisplayDimObj.GetAlternatePrecision
-        Dim swAltTolPre As Integer = DisplayDimObj.GetAlternateTolPrecision
 
         Dim units As Integer = swPartDoc.Extension.GetUserPreferenceInteger(51, 0)
         Dim intUnits As Integer = DisplayDimObj.GetUnits '単位
@@ -219,8 +214,7 @@ Friend Module mKosa
 
         typStr = DisplayDimObj.GetPrimaryTolPrecision
 
-        swPrimaryPrecision = DisplayDimObj.GetPrimaryPrecision
-        ' Value precision is replaced by the tolerance precision, so both end up equal.
+        ' Value precision is the tolerance precision, so both end up equal.
         swPrimaryPrecision = typStr
 
         Dim swAltPre As Integer = DisplayDimObj.GetAlternatePrecision
@@ -433,20 +427,14 @@ Friend Module mKosa
         ' Show the base configuration first. Values read from the active configuration below then
         ' come from the base.
         swActiveDoc.ShowConfiguration2(setStr)
-        Dim swConfiguration As SolidWorks.Interop.sldworks.Configuration
-        swConfiguration = swActiveDoc.GetActiveConfiguration
 
         Do Until swFtr Is Nothing
             swDispDim = swFtr.GetFirstDisplayDimension
             Do Until swDispDim Is Nothing
                 swDim = swDispDim.GetDimension
 
-                Dim swResFileName As String
-                Dim swResFileType As String
-                swResFileName = swFtr.Name
                 strDimName = swDim.FullName
                 swSwTol = swDim.Tolerance
-                swResFileType = swFtr.GetTypeName
 
                 '既に存在する場合は次へ
                 cnt = sform.ListView1.Items.Count
@@ -468,8 +456,6 @@ Friend Module mKosa
                         ilngCount = swDim.Value
                     End If
                     Dim MKNako As String
-                    Dim dblTolUpD As Double
-                    Dim dblTolDnD As Double
 
                     If swDispDim.GetType = swDimensionType_e.swAngularDimension Then
                         '角度のデータの場合,苦の　BSと取得
@@ -545,18 +531,11 @@ Friend Module mKosa
                             Continue Do
                     End Select
 
-                    Dim UDBN As Long
-
-                    UDBN = swSwTol.Type
-
                     Dim array1(1) As Double
                     compConfig = g_Hensu.g_ConfKSNameStr
 
-                    Dim m_swD As SolidWorks.Interop.sldworks.DisplayDimension
                     Dim kosa As Double
                     Dim kosa0 As Double
-
-                    m_swD = swDispDim
 
                     ' The rate-model configuration value in mm. Zero is taken to mean no value is
                     ' set yet: the rate defaults to 0.5 and the value is moved to mid-band below.
@@ -566,9 +545,9 @@ Friend Module mKosa
                     If kosa0 = 0 Then
                         kosa = 0.5
                     Else
-                        If m_swD.GetType = swDimensionType_e.swAngularDimension Then
+                        If swDispDim.GetType = swDimensionType_e.swAngularDimension Then
                             Dim tmp As Integer
-                            tmp = m_swD.GetPrimaryTolPrecision
+                            tmp = swDispDim.GetPrimaryTolPrecision
                             '公差の小数点位置
                             kosa0 = ChangeAglDim(kosa0, tmp) / 1000
                         End If
@@ -598,10 +577,10 @@ Friend Module mKosa
 
                     ' Read precision before ChangeDimValtoMKS changes it. The list item's Tag
                     ' keeps these original four values.
-                    arr1 = GetPrecision(m_swD)
+                    arr1 = GetPrecision(swDispDim)
 
                     If kosa0 = 0 Then
-                        KSMaster = ChangeDimValtoMKS(swActiveDoc, m_swD, setStr, compConfig, kosa, array1)
+                        KSMaster = ChangeDimValtoMKS(swActiveDoc, swDispDim, setStr, compConfig, kosa, array1)
                     Else
                         KSMaster = kosa0 / 1000
                     End If
@@ -635,15 +614,13 @@ Friend Module mKosa
                     Dim tmpDocUnits As Integer
                     Dim tmpUnis As Integer
                     tmpDocUnits = swActiveDoc.Extension.GetUserPreferenceInteger(51, 0)
-                    tmpUnis = m_swD.GetUnits
+                    tmpUnis = swDispDim.GetUnits
 
-                    If m_swD.GetType = swDimensionType_e.swAngularDimension Then
+                    If swDispDim.GetType = swDimensionType_e.swAngularDimension Then
                         ' 公差の小数点位置
                         Dim tmpIntTolPc As Integer
-                        tmpIntTolPc = m_swD.GetPrimaryTolPrecision
-                        ' The primary value precision overwrites the tolerance precision read just
-                        ' before. The angular display and column 8 use it.
-                        tmpIntTolPc = m_swD.GetPrimaryPrecision
+                        ' The angular display and column 8 use the primary value precision.
+                        tmpIntTolPc = swDispDim.GetPrimaryPrecision
 
                         If kosa0 = 0 Then
                             gridArray(6) = ChangeAglDim(KSMaster, tmpIntTolPc + 1)
@@ -657,13 +634,13 @@ Friend Module mKosa
                         ReDim Preserve gridArray(10)
                         gridArray(7) = If(kosa0 = 0, KSMaster, ChangeDimAgl(KSMaster * 1000, 8))
 
-                        gridArray(8) = String.Format("{0},{1},{2},{3}", m_swD.GetType.ToString, tmpDocUnits, tmpUnis, tmpIntTolPc)
+                        gridArray(8) = String.Format("{0},{1},{2},{3}", swDispDim.GetType.ToString, tmpDocUnits, tmpUnis, tmpIntTolPc)
                         gridArray(9) = array1(0)
                         gridArray(10) = array1(1)
 
                     Else
                         ReDim Preserve gridArray(8)
-                        gridArray(8) = m_swD.GetType.ToString
+                        gridArray(8) = swDispDim.GetType.ToString
                     End If
 
                     ' With both limits zero there is no band, so the rate column shows "-".
@@ -744,7 +721,6 @@ Friend Module mKosa
 
             '公差率適用モデルが存在する場合は処理中止
             If swActiveDoc.GetConfigurationByName(KSConfNameStr) IsNot Nothing Then
-                Dim tmp = PConfStr & "!#$%%$#!$$" & "公差率適用モデル"
                 ' If "<current>_公差率適用モデル" already exists, nothing is built from this
                 ' configuration.
                 MsgBox("公差率適用モデルコンフィグレーション「" & KSConfNameStr & "」をアクティブにしてから実行してください。", MsgBoxStyle.Critical, "公差率適用モデル作成ツール")
@@ -763,9 +739,6 @@ Friend Module mKosa
                     MsgBox("「_公差率適用モデル」が含まれないコンフィグレーションをアクティブにしてから実行してください。", MsgBoxStyle.Critical, "公差率適用モデル作成ツール")
                     Exit Sub
                 End If
-
-                after = VB.Mid(PConfStr, StartLenStr + 1)
-                Dim tmp = before & "!#$%%$#!$$" & after
             End If
 
         End If
