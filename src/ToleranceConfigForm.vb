@@ -30,19 +30,19 @@ Public Class ToleranceConfigForm
 
         ' Only selected rows are recalculated; the checked state does not matter here.
         For Each lvitem As ListViewItem In ListView1.SelectedItems
-            Dim KosaVal2 As Integer
+            Dim DimType As Integer
             ' Column 8 has no header. Its first comma-separated field is the code passed to
             ' DimValKirisage; code 3 also fills column 7 through ChangeDimAgl.
             Dim getHenkenAry As String() = lvitem.SubItems(8).Text.Split(",")
-            KosaVal2 = getHenkenAry(0)
+            DimType = getHenkenAry(0)
             ' The list shows millimetres and the API uses metres, so 12.5 is passed as 0.0125 and
             ' the result is scaled back by 1000. The lower tolerance (column 4) is passed before
             ' the upper one (column 3).
-            Dim AfterVal As Double = DimValKirisage(CDbl(lvitem.SubItems(2).Text) / 1000, CDbl(lvitem.SubItems(4).Text) / 1000, CDbl(lvitem.SubItems(3).Text) / 1000, 8, KosaVal / 100, KosaVal2, 1, 1)
+            Dim AfterVal As Double = DimValKirisage(CDbl(lvitem.SubItems(2).Text) / 1000, CDbl(lvitem.SubItems(4).Text) / 1000, CDbl(lvitem.SubItems(3).Text) / 1000, 8, KosaVal / 100, DimType, 1, 1)
 
             lvitem.SubItems(5).Text = KosaVal
 
-            If KosaVal2 = swDimensionType_e.swAngularDimension Then
+            If DimType = swDimensionType_e.swAngularDimension Then
                 lvitem.SubItems(6).Text = AfterVal * 1000
                 lvitem.SubItems(7).Text = ChangeDimAgl(AfterVal * 1000, 8)
             Else
@@ -299,16 +299,16 @@ NextConfigSet:
     Private Sub ToleranceConfigForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         Dim swModelDoc As ModelDoc2 = swApplication.ActiveDoc
-        Dim strFeatName As String
+        Dim strDimName As String
 
         For i As Integer = 0 To ListView1.Items.Count - 1
             If g_Cancel AndAlso ListView1.Items(i).Checked = True Then
                 Continue For
             End If
-            strFeatName = ListView1.Items(i).SubItems(0).Text
+            strDimName = ListView1.Items(i).SubItems(0).Text
             ' SelectByID2 serves as an existence check; a row whose dimension is not found is
             ' skipped.
-            If swModelDoc.Extension.SelectByID2(strFeatName, "DIMENSION", 0.0#, 0.0#, 0.0#, True, 0, Nothing, 0) Then
+            If swModelDoc.Extension.SelectByID2(strDimName, "DIMENSION", 0.0#, 0.0#, 0.0#, True, 0, Nothing, 0) Then
 
                 Dim DimPos As Short
                 Dim DimHenkoStr As String
@@ -333,7 +333,7 @@ NextConfigSet:
                 ' The precision to restore is kept in the item's Tag.
                 SetPrecision(SwDisdim, ListView1.Items(i).Tag)
 
-                swModelDoc.Extension.SelectByID2(strFeatName, "DIMENSION", 0.0#, 0.0#, 0.0#, True, 0, Nothing, 0)
+                swModelDoc.Extension.SelectByID2(strDimName, "DIMENSION", 0.0#, 0.0#, 0.0#, True, 0, Nothing, 0)
             End If
         Next
 

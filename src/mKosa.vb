@@ -7,7 +7,7 @@ Imports SolidWorks.Interop.swconst
 Friend Module mKosa
     ' ; SolidWorks
     Public swActiveDoc As SolidWorks.Interop.sldworks.ModelDoc2
-    Public g_DisPlayDimObj As SolidWorks.Interop.sldworks.DisplayDimension
+    Public g_DisplayDimObj As SolidWorks.Interop.sldworks.DisplayDimension
     Public g_DimObj As SolidWorks.Interop.sldworks.Dimension
 
     Private ds_DimPrecision As Integer        '寸法精度
@@ -97,15 +97,15 @@ Friend Module mKosa
             dimBSVal = DimObj.GetSystemValue2(ConfKSNameStr)
         End If
 
-        Dim typStr As Integer
+        Dim dimType As Integer
         '寸法の種類、単位の取得
-        typStr = DisplayDimObj.GetType
+        dimType = DisplayDimObj.GetType
 
         Dim units As Integer = swPartDoc.Extension.GetUserPreferenceInteger(51, 0)
         Dim intUnits As Integer = DisplayDimObj.GetUnits '単位
 
         '新寸法
-        dimRanKSVal = DimValKirisage(dimBSVal, tolValVar(0), tolValVar(1), 8, HizyuDbl, typStr, units, intUnits)    ' (Toleranceではなく、必ずPrecisionをMaxに設定する)
+        dimRanKSVal = DimValKirisage(dimBSVal, tolValVar(0), tolValVar(1), 8, HizyuDbl, dimType, units, intUnits)    ' (Toleranceではなく、必ずPrecisionをMaxに設定する)
 
         'Zero合わせ
         ZeroAwaseDim_new(dimRanKSVal, DisplayDimObj, DimObj.GetToleranceValues, True)
@@ -207,21 +207,20 @@ Friend Module mKosa
     End Function
 
     Public Function ZeroAwaseDim(ByVal DimValDbl As Double, ByVal DisplayDimObj As SolidWorks.Interop.sldworks.DisplayDimension) As Boolean
-        Dim typStr As Integer '単位
 
         Dim swPrimaryPrecision As Integer '寸法の小数点位置
         Dim swPrimaryTolPrecision As Integer '公差の小数点位置
 
-        typStr = DisplayDimObj.GetPrimaryTolPrecision
+        swPrimaryTolPrecision = DisplayDimObj.GetPrimaryTolPrecision
 
         ' Value precision is the tolerance precision, so both end up equal.
-        swPrimaryPrecision = typStr
+        swPrimaryPrecision = swPrimaryTolPrecision
 
         Dim swAltPre As Integer = DisplayDimObj.GetAlternatePrecision
         Dim swAltTolPre As Integer = DisplayDimObj.GetAlternateTolPrecision
 
         Dim tmpA, tmpB As Double
-        tmpA = DimValDbl * 1000 * (10 ^ typStr)
+        tmpA = DimValDbl * 1000 * (10 ^ swPrimaryTolPrecision)
         tmpB = Int(tmpA)    '少数点を含めて返す
         ' True when the scaled value's fractional part is below 0.1. Then precision stays at the
         ' tolerance precision; otherwise it is raised by one.
@@ -229,7 +228,7 @@ Friend Module mKosa
             '小数点が出ない場合
 
             'Zeroをあわせる
-            DisplayDimObj.SetPrecision(False, typStr, swAltPre, swPrimaryPrecision, swAltTolPre)
+            DisplayDimObj.SetPrecision(False, swPrimaryTolPrecision, swAltPre, swPrimaryPrecision, swAltTolPre)
             Return True
         Else
             '小数点があらわれた場合
@@ -240,17 +239,16 @@ Friend Module mKosa
     End Function
 
     Public Function ZeroAwaseDim_new(ByVal DimValDbl As Double, ByVal DisplayDimObj As SolidWorks.Interop.sldworks.DisplayDimension, ByVal disMaxMin() As Double, ByVal ChangeAngle As Boolean) As Boolean
-        Dim swDispDimType As Integer   '単位
 
         Dim swPrimaryPrecision As Integer   '寸法の小数点位置
         Dim swPrimaryTolPrecision As Integer  '公差の小数点位置
 
         If DisplayDimObj.GetType <> swDimensionType_e.swAngularDimension Then
-            swDispDimType = GetLength(DimValDbl)
+            swPrimaryPrecision = GetLength(DimValDbl)
 
-            swPrimaryPrecision = GetLength(disMaxMin(0))
-            If swPrimaryPrecision < GetLength(disMaxMin(1)) Then
-                swPrimaryPrecision = GetLength(disMaxMin(1))
+            swPrimaryTolPrecision = GetLength(disMaxMin(0))
+            If swPrimaryTolPrecision < GetLength(disMaxMin(1)) Then
+                swPrimaryTolPrecision = GetLength(disMaxMin(1))
             End If
         Else
             ' 公差の小数点位置
@@ -273,32 +271,32 @@ Friend Module mKosa
                 tmpIntDimPc = DisplayDimObj.GetPrimaryTolPrecision2
             End If
 
-            swDispDimType = GetLength((ChangeAglDim(DimValDbl, tmpIntDimPc) / 1000))
+            swPrimaryPrecision = GetLength((ChangeAglDim(DimValDbl, tmpIntDimPc) / 1000))
 
             'Zero合わせ
             If ChangeAngle Then
                 ' The /1000 cancels the *1000 inside GetLength, so decimals are counted in
                 ' degrees. The 8 keeps 9 decimals before counting.
-                swPrimaryPrecision = GetLength((ChangeAglDim(disMaxMin(0) / 1000, 8)))
-                If swPrimaryPrecision < GetLength((ChangeAglDim(disMaxMin(1) / 1000, 8))) Then
-                    swPrimaryPrecision = GetLength((ChangeAglDim(disMaxMin(1) / 1000, 8)))
+                swPrimaryTolPrecision = GetLength((ChangeAglDim(disMaxMin(0) / 1000, 8)))
+                If swPrimaryTolPrecision < GetLength((ChangeAglDim(disMaxMin(1) / 1000, 8))) Then
+                    swPrimaryTolPrecision = GetLength((ChangeAglDim(disMaxMin(1) / 1000, 8)))
                 End If
             Else
-                swPrimaryPrecision = GetLength(disMaxMin(0))
-                If swPrimaryPrecision < GetLength(disMaxMin(1)) Then
-                    swPrimaryPrecision = GetLength(disMaxMin(1))
+                swPrimaryTolPrecision = GetLength(disMaxMin(0))
+                If swPrimaryTolPrecision < GetLength(disMaxMin(1)) Then
+                    swPrimaryTolPrecision = GetLength(disMaxMin(1))
                 End If
                 ' In this branch the value digits are set to the tolerance digits + 2, ignoring
                 ' DimValDbl.
-                swDispDimType = swPrimaryPrecision + 2
+                swPrimaryPrecision = swPrimaryTolPrecision + 2
             End If
         End If
 
         Dim swNewPrimaryPrecision As Integer
         Dim swNewPrimaryTolPrecision As Integer
 
-        swNewPrimaryPrecision = swDispDimType
-        swNewPrimaryTolPrecision = swDispDimType
+        swNewPrimaryPrecision = swPrimaryPrecision
+        swNewPrimaryTolPrecision = swPrimaryPrecision
 
         Dim swPrimaryPrecision2 As Integer '*** 元寸法精度
         If DisplayDimObj.GetPrimaryPrecision2 = -2 Then
@@ -309,8 +307,8 @@ Friend Module mKosa
 
         ' The new value precision is never lower than the current one. A -2 (document setting) is
         ' first replaced by the document default.
-        If swDispDimType > swPrimaryPrecision2 Then
-            swNewPrimaryPrecision = swDispDimType
+        If swPrimaryPrecision > swPrimaryPrecision2 Then
+            swNewPrimaryPrecision = swPrimaryPrecision
         Else
             swNewPrimaryPrecision = swPrimaryPrecision2
         End If
@@ -332,8 +330,8 @@ Friend Module mKosa
 
         ' Tolerance precision is likewise the larger of the digits the limits need and the current
         ' tolerance precision. A -3 (same as value) resolves to the new value precision.
-        If swPrimaryPrecision > swPrimaryTolPrecision2 Then
-            swNewPrimaryTolPrecision = swPrimaryPrecision
+        If swPrimaryTolPrecision > swPrimaryTolPrecision2 Then
+            swNewPrimaryTolPrecision = swPrimaryTolPrecision
         Else
             swNewPrimaryTolPrecision = swPrimaryTolPrecision2
         End If
@@ -394,16 +392,16 @@ Friend Module mKosa
 
         Dim swSwTol As SolidWorks.Interop.sldworks.IDimensionTolerance
         Dim strDimName As String
-        Dim ilngCount As Decimal
-        Dim setStr As String
+        Dim decDimVal As Decimal
+        Dim BSConfNameStr As String
         Dim strTolTyp As String = ""
         Dim dblTolUp As Double
         Dim dblTolDn As Double
-        Dim USBN As Boolean
+        Dim KosaOverFg As Boolean
         Dim sform As New ToleranceConfigForm
 
         Dim c As Integer = 0
-        Dim compConfig As String
+        Dim KSConfNameStr As String
 
         '--チェックした寸法名称を表示する
 
@@ -416,17 +414,17 @@ Friend Module mKosa
         swModelDoc.SetUserPreferenceToggle(32, True)
 
         swFtr = swModelDoc.IFirstFeature
-        USBN = False
+        KosaOverFg = False
         Dim cnt As Integer
         Dim findFg As Boolean
 
         '公差率適用モデルを一番下に配置必要なし
 
-        compConfig = g_Hensu.g_ConfKSNameStr
-        setStr = g_Hensu.g_ConfBSNameStr
+        KSConfNameStr = g_Hensu.g_ConfKSNameStr
+        BSConfNameStr = g_Hensu.g_ConfBSNameStr
         ' Show the base configuration first. Values read from the active configuration below then
         ' come from the base.
-        swActiveDoc.ShowConfiguration2(setStr)
+        swActiveDoc.ShowConfiguration2(BSConfNameStr)
 
         Do Until swFtr Is Nothing
             swDispDim = swFtr.GetFirstDisplayDimension
@@ -451,11 +449,11 @@ Friend Module mKosa
                 ' Only driving, editable dimensions with a tolerance are listed.
                 If findFg = False AndAlso swDim.DrivenState = swDrivenState_e.swDriving AndAlso (swSwTol.Type <> swTolType_e.swTolNONE And swDim.ReadOnly = False) Then
                     strDimName = swDim.FullName
-                    ilngCount = swDim.GetSystemValue2(setStr) * 1000
-                    If ilngCount = 0 Then
-                        ilngCount = swDim.Value
+                    decDimVal = swDim.GetSystemValue2(BSConfNameStr) * 1000
+                    If decDimVal = 0 Then
+                        decDimVal = swDim.Value
                     End If
-                    Dim MKNako As String
+                    Dim strDimVal As String
 
                     If swDispDim.GetType = swDimensionType_e.swAngularDimension Then
                         '角度のデータの場合,苦の　BSと取得
@@ -486,11 +484,11 @@ Friend Module mKosa
                         ' configuration value, but only when the base value is exactly zero.
                         If ktAngle = 0 Then
                             If swDim.GetSystemValue2(swConfig.Name) = 0 Then
-                                MKNako = swDim.GetSystemValue2(compConfig)
-                                MKNako = ChangeAglDim(CDbl(MKNako), pre)
+                                strDimVal = swDim.GetSystemValue2(KSConfNameStr)
+                                strDimVal = ChangeAglDim(CDbl(strDimVal), pre)
                             End If
                         Else
-                            MKNako = ktAngle.ToString
+                            strDimVal = ktAngle.ToString
                         End If
 
                         If swSwTol.Type = swTolType_e.swTolSYMMETRIC Then
@@ -502,7 +500,7 @@ Friend Module mKosa
                         End If
                     Else
 
-                        MKNako = ilngCount
+                        strDimVal = decDimVal
                         ' Symmetric tolerance stores one value, so the lower limit is its
                         ' negative.
                         If swSwTol.Type = swTolType_e.swTolSYMMETRIC Then
@@ -532,7 +530,7 @@ Friend Module mKosa
                     End Select
 
                     Dim array1(1) As Double
-                    compConfig = g_Hensu.g_ConfKSNameStr
+                    KSConfNameStr = g_Hensu.g_ConfKSNameStr
 
                     Dim kosa As Double
                     Dim kosa0 As Double
@@ -540,7 +538,7 @@ Friend Module mKosa
                     ' The rate-model configuration value in mm. Zero is taken to mean no value is
                     ' set yet: the rate defaults to 0.5 and the value is moved to mid-band below.
                     ' A nonzero value is kept, and its rate is computed from it.
-                    kosa0 = swDim.GetSystemValue2(compConfig) * 1000
+                    kosa0 = swDim.GetSystemValue2(KSConfNameStr) * 1000
 
                     If kosa0 = 0 Then
                         kosa = 0.5
@@ -552,13 +550,13 @@ Friend Module mKosa
                             kosa0 = ChangeAglDim(kosa0, tmp) / 1000
                         End If
 
-                        kosa = (GetKosa(kosa0, CDbl(MKNako), dblTolDn, dblTolUp)) / 100 / 100
+                        kosa = (GetKosa(kosa0, CDbl(strDimVal), dblTolDn, dblTolUp)) / 100 / 100
 
 
-                        ' A value outside its band stops the whole scan. USBN makes the outer loop
-                        ' exit too, and the message names this dimension.
+                        ' A value outside its band stops the whole scan. KosaOverFg makes the outer
+                        ' loop exit too, and the message names this dimension.
                         If kosa > 1 Or kosa < 0 Then
-                            USBN = True
+                            KosaOverFg = True
                             Exit Do
                         End If
                     End If
@@ -580,7 +578,7 @@ Friend Module mKosa
                     arr1 = GetPrecision(swDispDim)
 
                     If kosa0 = 0 Then
-                        KSMaster = ChangeDimValtoMKS(swActiveDoc, swDispDim, setStr, compConfig, kosa, array1)
+                        KSMaster = ChangeDimValtoMKS(swActiveDoc, swDispDim, BSConfNameStr, KSConfNameStr, kosa, array1)
                     Else
                         KSMaster = kosa0 / 1000
                     End If
@@ -609,21 +607,21 @@ Friend Module mKosa
 
                     '########################################################################
                     '####################################################################
-                    Dim gridArray() As String = {strDimName, strTolTyp, MKNako, tmpTol0Str, tmpTol1Str, kosa * 100, KSMaster * 1000}
+                    Dim gridArray() As String = {strDimName, strTolTyp, strDimVal, tmpTol0Str, tmpTol1Str, kosa * 100, KSMaster * 1000}
                     '####################################################################
                     Dim tmpDocUnits As Integer
-                    Dim tmpUnis As Integer
+                    Dim tmpUnits As Integer
                     tmpDocUnits = swActiveDoc.Extension.GetUserPreferenceInteger(51, 0)
-                    tmpUnis = swDispDim.GetUnits
+                    tmpUnits = swDispDim.GetUnits
 
                     If swDispDim.GetType = swDimensionType_e.swAngularDimension Then
-                        ' 公差の小数点位置
-                        Dim tmpIntTolPc As Integer
+                        ' 寸法の小数点位置
+                        Dim tmpIntDimPc As Integer
                         ' The angular display and column 8 use the primary value precision.
-                        tmpIntTolPc = swDispDim.GetPrimaryPrecision
+                        tmpIntDimPc = swDispDim.GetPrimaryPrecision
 
                         If kosa0 = 0 Then
-                            gridArray(6) = ChangeAglDim(KSMaster, tmpIntTolPc + 1)
+                            gridArray(6) = ChangeAglDim(KSMaster, tmpIntDimPc + 1)
                         Else
                             gridArray(6) = KSMaster * 1000
                         End If
@@ -634,7 +632,7 @@ Friend Module mKosa
                         ReDim Preserve gridArray(10)
                         gridArray(7) = If(kosa0 = 0, KSMaster, ChangeDimAgl(KSMaster * 1000, 8))
 
-                        gridArray(8) = String.Format("{0},{1},{2},{3}", swDispDim.GetType.ToString, tmpDocUnits, tmpUnis, tmpIntTolPc)
+                        gridArray(8) = String.Format("{0},{1},{2},{3}", swDispDim.GetType.ToString, tmpDocUnits, tmpUnits, tmpIntDimPc)
                         gridArray(9) = array1(0)
                         gridArray(10) = array1(1)
 
@@ -655,7 +653,7 @@ Friend Module mKosa
 
                 swDispDim = swFtr.GetNextDisplayDimension(swDispDim)
             Loop
-            If USBN = True Then
+            If KosaOverFg = True Then
                 Exit Do
             End If
 
@@ -663,9 +661,9 @@ Friend Module mKosa
         Loop
 
         ' Leave the rate-model configuration active and rebuild before showing the dialog.
-        swActiveDoc.ShowConfiguration2(compConfig)
+        swActiveDoc.ShowConfiguration2(KSConfNameStr)
         swActiveDoc.EditRebuild3()
-        If USBN = False Then
+        If KosaOverFg = False Then
 
             sform.ShowDialog()
         Else
@@ -789,7 +787,7 @@ Friend Module mKosa
         End If
 
         g_DimObj = Nothing
-        g_DisPlayDimObj = Nothing
+        g_DisplayDimObj = Nothing
         swActiveDoc = Nothing
     End Sub
 
