@@ -271,15 +271,15 @@ Friend Module mKosa
                 tmpIntDimPc = DisplayDimObj.GetPrimaryTolPrecision2
             End If
 
-            swPrimaryPrecision = GetLength((ChangeAglDim(DimValDbl, tmpIntDimPc) / 1000))
+            swPrimaryPrecision = GetLength(ChangeAglDim(DimValDbl, tmpIntDimPc) / 1000)
 
             'Zero合わせ
             If ChangeAngle Then
                 ' The /1000 cancels the *1000 inside GetLength, so decimals are counted in
                 ' degrees. The 8 keeps 9 decimals before counting.
-                swPrimaryTolPrecision = GetLength((ChangeAglDim(disMaxMin(0) / 1000, 8)))
-                If swPrimaryTolPrecision < GetLength((ChangeAglDim(disMaxMin(1) / 1000, 8))) Then
-                    swPrimaryTolPrecision = GetLength((ChangeAglDim(disMaxMin(1) / 1000, 8)))
+                swPrimaryTolPrecision = GetLength(ChangeAglDim(disMaxMin(0) / 1000, 8))
+                If swPrimaryTolPrecision < GetLength(ChangeAglDim(disMaxMin(1) / 1000, 8)) Then
+                    swPrimaryTolPrecision = GetLength(ChangeAglDim(disMaxMin(1) / 1000, 8))
                 End If
             Else
                 swPrimaryTolPrecision = GetLength(disMaxMin(0))
@@ -550,7 +550,7 @@ Friend Module mKosa
                             kosa0 = ChangeAglDim(kosa0, tmp) / 1000
                         End If
 
-                        kosa = (GetKosa(kosa0, CDbl(strDimVal), dblTolDn, dblTolUp)) / 100 / 100
+                        kosa = GetKosa(kosa0, CDbl(strDimVal), dblTolDn, dblTolUp) / 100 / 100
 
 
                         ' A value outside its band stops the whole scan. KosaOverFg makes the outer
